@@ -37,6 +37,7 @@ Public Class Form1
                 ' A missing service key, or a Start value that is absent or not numeric, throws on
                 ' the comparisons below, and the Catch skips that service.
                 startupType = rKey.GetValue("Start", "")
+                rKey.Close()
 
                 ' Evaluate and adjust int to string
                 If startupType = 0 Then
