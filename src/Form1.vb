@@ -57,11 +57,11 @@ Public Class Form1
                 ' stop disabled servace (only if running)
                 If startupType = "disabled" Then
                     ' The stop line is written before the config line of the same service.
-                    fWriter.WriteLine("sc stop " & Chr(34) & serviceName & Chr(34))
+                    fWriter.WriteLine("sc stop " & ControlChars.Quote & serviceName & ControlChars.Quote)
                 End If
 
                 ' Print the service name and startup type in command line format
-                fWriter.WriteLine("sc config " & Chr(34) & serviceName & Chr(34) & " start= " & startupType)
+                fWriter.WriteLine("sc config " & ControlChars.Quote & serviceName & ControlChars.Quote & " start= " & startupType)
 
             Catch ex As Exception
 
@@ -73,7 +73,7 @@ Public Class Form1
         fWriter.Close()
         ' The writer is closed first so every buffered line is on disk before the editor opens the
         ' file.
-        Shell("notepad.exe " & Chr(34) & fpath & Chr(34), AppWinStyle.NormalFocus)
+        Shell("notepad.exe " & ControlChars.Quote & fpath & ControlChars.Quote, AppWinStyle.NormalFocus)
 
         ' close program
         Timer1.Enabled = True

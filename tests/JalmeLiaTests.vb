@@ -20,7 +20,7 @@ Public Class JalmeLiaTests
         Dim bat = Path.ChangeExtension(exe, ".bat")
         File.WriteAllText(bat, "stale line" & vbLf)
 
-        Dim start As New ProcessStartInfo("mono", Chr(34) & exe & Chr(34)) With {
+        Dim start As New ProcessStartInfo("mono", ControlChars.Quote & exe & ControlChars.Quote) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Encoding.GetEncoding(1252)}
         Dim stubs = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs"))
         start.EnvironmentVariables("PATH") = stubs & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH")
@@ -41,7 +41,7 @@ Public Class JalmeLiaTests
         Dim types As New Dictionary(Of String, String) From {
             {"boot", "boot"}, {"system", "system"}, {"auto", "auto"}, {"demand", "demand"}, {"disabled", "disabled"},
             {"other", "N.A"}, {"disabled spaced", "disabled"}, {"café", "auto"}}
-        Dim expected = types.Select(Function(service) "sc config " & Chr(34) & service.Key & Chr(34) & " start= " & service.Value)
+        Dim expected = types.Select(Function(service) "sc config " & ControlChars.Quote & service.Key & ControlChars.Quote & " start= " & service.Value)
         Assert.Equal(expected.OrderBy(Function(line) line), configs.OrderBy(Function(line) line))
         ' Each disabled service, and no other, has its stop line directly before its config line.
         Assert.Equal(configs.SelectMany(Function(line) If(line.EndsWith(" start= disabled"),
