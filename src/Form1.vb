@@ -10,7 +10,7 @@ Public Class Form1
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        ' opening the service file in the StreamWrite
+        ' opening the service file in the StreamWriter
         Dim fWriter As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(fpath, False, System.Text.Encoding.GetEncoding(1252))
 
         ' Print some info
@@ -34,8 +34,8 @@ Public Class Form1
 
                 ' Extract the startup type for this service
                 Dim startupType As String
-                ' A missing service key, or a Start value that is absent or not numeric, throws on
-                ' the comparisons below, and the Catch skips that service.
+                ' A missing service key throws here, and a Start value that is absent or not numeric
+                ' throws on the comparisons below; either way the Catch skips that service.
                 startupType = rKey.GetValue("Start", "")
                 rKey.Close()
 
@@ -54,7 +54,7 @@ Public Class Form1
                     startupType = "N.A"
                 End If
 
-                ' stop disabled servace (only if running)
+                ' stop disabled service (only if running)
                 If startupType = "disabled" Then
                     ' The stop line is written before the config line of the same service.
                     fWriter.WriteLine("sc stop " & ControlChars.Quote & serviceName & ControlChars.Quote)
